@@ -1,0 +1,3 @@
+Public Class ErrorLogForm
+
+End Class
