@@ -247,7 +247,7 @@ Public Class userAllForm
 
             If installProg IsNot Nothing Then
                 ' Drops the file name, e.g. "C:\Setup\InstallARUtils.exe" gives "C:\Setup".
-                FolderExecutable = installProg.Substring(0, installProg.LastIndexOf("\"))
+                FolderExecutable = Path.GetDirectoryName(installProg)
                 strMsg = strMsg & vbCrLf & checkForLicense(datafolder) & vbCrLf
                 strMsg = strMsg & installDataFolderFiles(datafolder)
             End If
