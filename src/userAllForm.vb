@@ -57,14 +57,13 @@ Public Class userAllForm
                 'in case the installation directory contains a space - up to the next /x: entry, reconstruct the path
                 addinFolder = CmdArgs(cmd).Substring(3)
                 ' Joining only happens with three or more arguments. Every argument after /D: is
-                ' appended with a space until one containing "/e:", so any other flag placed after
-                ' /D: becomes part of the path.
+                ' appended with a space until a flag, one starting with "/" or containing "/e:".
                 If CmdArgs.GetUpperBound(0) > 1 Then
                     For twoNd = cmd + 1 To CmdArgs.GetUpperBound(0)
-                        If Not CmdArgs(twoNd).ToLower.Contains("/e:") Then
+                        If Not CmdArgs(twoNd).ToLower.Contains("/e:") And Not CmdArgs(twoNd).StartsWith("/") Then
                             addinFolder = addinFolder & " " & CmdArgs(twoNd)
                         Else
-                            ' The outer Next then advances to the "/e:" argument itself.
+                            ' The outer Next then advances to the flag itself.
                             cmd = twoNd - 1
                             Exit For
                         End If
@@ -92,7 +91,7 @@ Public Class userAllForm
 
         'The .addin file name for arutils does NOT include a version number. For Tru add it because
         'it won't conflict with the arutils.addin namespace.
-        If ver = "2012" Then
+        If ver = "2012" And addinstr = "ARUtils" Then
             AddInName = "arutils.addin"
         Else
             AddInName = addinstr & ver & ".addin"
@@ -141,6 +140,7 @@ Public Class userAllForm
                     Directory.CreateDirectory(ManifestFolder)
                 Catch ex As Exception
                     strMsg = strMsg & "Problems creating addIn directory." & ManifestFolder & vbCrLf & ex.Message & vbCrLf
+                    errorLogBox(strMsg, "Install Log", True)
                     Exit Sub 'handled error so no need to return flag.
                 End Try
             End If
@@ -197,12 +197,12 @@ Public Class userAllForm
 
             strMsg = strMsg & "Deleting files from: " & addinFolder & "data" & vbCrLf & vbCrLf
             ' Only files directly in data are deleted; subfolders and the folder itself remain.
-            For Each f As String In Directory.GetFiles(addinFolder & "data")
+            For Each f As String In If(Directory.Exists(addinFolder & "data"), Directory.GetFiles(addinFolder & "data"), {})
                 Try
                     File.Delete(f)
                     strMsg = strMsg & "--- Deleted: " & f & vbCrLf
                 Catch ex As Exception
-                    strMsg = strMsg & "FAILED DELETION OF: " & addinFolder & "data\" & f & vbCrLf & vbCrLf
+                    strMsg = strMsg & "FAILED DELETION OF: " & f & vbCrLf & ex.Message & vbCrLf & vbCrLf
                 End Try
             Next
 
@@ -239,7 +239,7 @@ Public Class userAllForm
 
             Dim datafolder As String = addinFolder & "data\"
             If viewlisticVP Then
-                File.Create(datafolder & "viewlisticVP.inf")
+                File.Create(datafolder & "viewlisticVP.inf").Close()
             End If
             ' Licence and data files sit beside the running installer, not beside this program, so
             ' its location is found from the process list.
@@ -433,7 +433,7 @@ StartAgain:
 
 
     ''' <summary>
-    ''' For 2012 the name is "ArUtils" and the assembly path is folder &amp; "ArUtils.dll".
+    ''' For ARUtils 2012 the name is "ArUtils" and the assembly path is folder &amp; "ArUtils.dll".
     ''' Otherwise it is e.g. "TrustructNew2014" with folder &amp; "TrustructNew2014.dll". Each
     ''' product keeps a fixed AddInId, which Revit uses to identify the add-in.
     ''' </summary>
@@ -441,7 +441,7 @@ StartAgain:
         Dim resp As String = ""
         'write addin file
         Dim addinName As String = addinstr & ver
-        If ver = "2012" Then
+        If ver = "2012" And addinstr.ToLower.Contains("arutils") Then
             addinName = "ArUtils"
             ver = ""
         End If

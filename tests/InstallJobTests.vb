@@ -18,6 +18,9 @@ Public Class InstallJobTests
         Assert.Equal(userAllForm.generateAddin("2014", AddinFolder & "\", "ARUtils") & vbCrLf, File.ReadAllText(written))
         Assert.Contains("ARUtils2014.addin created.", Log)
         Assert.StartsWith("Unable to find installer program.", Messages.Single)
+        userAllForm.FolderAllData = written
+        Install({"/V:2014", "/D:" & AddinFolder}, "OK")
+        Assert.Contains("Problems creating addIn directory.", Log)
     End Sub
 
     <Fact>
@@ -50,6 +53,7 @@ Public Class InstallJobTests
 
     <Theory>
     <InlineData("/V:2012", "arutils.addin", "ArUtils", "5d9c4e00-0a10-4f4c-b803-4c70d6155ded", "ARUtils")>
+    <InlineData("/T /V:2012", "TrustructNew2012.addin", "TrustructNew2012", "5d9c4e00-0a10-4f4c-b803-4c70d6155dff", "TrustructNew")>
     <InlineData("/T /V:2014", "TrustructNew2014.addin", "TrustructNew2014", "5d9c4e00-0a10-4f4c-b803-4c70d6155dff", "TrustructNew")>
     <InlineData("/T3 /V:2014", "Trustruct_V32014.addin", "Trustruct_V32014", "5d9c4e00-0a10-4f4c-b803-4c70d6155d03", "Trustruct_V3")>
     Public Sub ProductAndVersionNameTheManifest(flags As String, fileName As String, name As String, id As String, className As String)
@@ -79,6 +83,9 @@ Public Class InstallJobTests
         Assert.False(File.Exists(Manifest(userAllForm.FolderUserData, "ARUtils2014.addin")))
         Assert.Equal({"keep"}, Directory.GetFileSystemEntries(DataFolder).Select(AddressOf Path.GetFileName))
         Assert.Contains("--- Deleted: ", Log)
+        Directory.Delete(DataFolder, True)
+        Install({"/V:2014", "/D:" & AddinFolder, "/U"})
+        Assert.Contains("Deleting files from: " & AddinFolder & "\data", Log)
     End Sub
 
     <Fact>
