@@ -145,12 +145,11 @@ Public Class userAllForm
                 End Try
             End If
 
-            ' MsgBox returns 6 for Yes. Starting at 6 means the file is written without a prompt
-            ' when it does not exist yet.
-            Dim response As Integer = 6 'DialogResult.OK equates to 1, Yes == 6
+            ' Starting at Yes means the file is written without a prompt when it does not exist yet.
+            Dim response As Integer = MsgBoxResult.Yes
             If File.Exists(ManifestFolder & AddInName) Then response = MsgBox("ARUtils manifest file " & vbCrLf & vbCrLf & """" & ManifestFolder & AddInName & """" & vbCrLf & vbCrLf & " already exists. Overwrite?", MsgBoxStyle.YesNo)
 
-            If response = 6 Then
+            If response = MsgBoxResult.Yes Then
                 Try
                     ' writelog deletes any existing file first, then writes the text through
                     ' Scripting.FileSystemObject. It shows its own message and returns False on
@@ -212,7 +211,7 @@ Public Class userAllForm
         ' offered removal of one of them.
         If File.Exists(systemAddinFile) And File.Exists(userAddinFile) Then
             Dim resp As Integer = MsgBox("You have both a system and a user .addin file for ARUtils. This will cause problems. Delete user addin file?", MsgBoxStyle.YesNo)
-            If resp = 6 Then
+            If resp = MsgBoxResult.Yes Then
                 Try
                     File.Delete(userAddinFile)
                     strMsg = strMsg & userAddinFile & " deleted. Restart Revit to finish." & vbCrLf & vbCrLf
@@ -221,7 +220,7 @@ Public Class userAllForm
                 End Try
             Else
                 resp = MsgBox("Try to delete system .addin file?", MsgBoxStyle.YesNo)
-                If resp = 6 Then
+                If resp = MsgBoxResult.Yes Then
                     Try
                         File.Delete(systemAddinFile)
                         strMsg = strMsg & systemAddinFile & " deleted. Restart Revit to finish." & vbCrLf & vbCrLf
@@ -376,14 +375,14 @@ StartAgain:
                     End If
 
                     If firstFile Then
-                        Dim rslt As Integer = 6
+                        Dim rslt As Integer
                         rslt = MsgBox("ARUtils - Company 'Data' file install" & vbCrLf & vbCrLf & _
                            "Target file exists and is different: " & fileDiffAsString(fd) & vbCrLf & vbCrLf & vbTab & _
                            dataFolder & downFile.Name & vbCrLf & vbCrLf & "Overwrite this and other differing files with company standard files?", MsgBoxStyle.YesNo)
                         ' After Yes the whole scan restarts with fileAsBak set, so files already
                         ' checked are compared again and their lines appear twice in the feedback.
                         ' After No, firstFile stays False and no further prompts are shown.
-                        If rslt = 6 Then fileAsBak = True : firstFile = False : GoTo StartAgain
+                        If rslt = MsgBoxResult.Yes Then fileAsBak = True : firstFile = False : GoTo StartAgain
                     End If
                     firstFile = False
                     FeedBack += "File exists - not copied: " & dataFolder & downFile.Name & vbCrLf
