@@ -59,12 +59,12 @@ Public Class userAllForm
                 ' Joining only happens with three or more arguments. Every argument after /D: is
                 ' appended with a space until a flag, one starting with "/" or containing "/e:".
                 If CmdArgs.GetUpperBound(0) > 1 Then
-                    For twoNd = cmd + 1 To CmdArgs.GetUpperBound(0)
-                        If Not CmdArgs(twoNd).ToLower.Contains("/e:") And Not CmdArgs(twoNd).StartsWith("/") Then
-                            addinFolder = addinFolder & " " & CmdArgs(twoNd)
+                    For nextArg = cmd + 1 To CmdArgs.GetUpperBound(0)
+                        If Not CmdArgs(nextArg).ToLower.Contains("/e:") And Not CmdArgs(nextArg).StartsWith("/") Then
+                            addinFolder = addinFolder & " " & CmdArgs(nextArg)
                         Else
                             ' The outer Next then advances to the flag itself.
-                            cmd = twoNd - 1
+                            cmd = nextArg - 1
                             Exit For
                         End If
                     Next
