@@ -86,7 +86,7 @@ Public Class userAllForm
         ' backslash.
         If addinFolder.Last <> "\" Then addinFolder = addinFolder & "\"
 
-        Dim currUser As String = SystemInformation.UserName.ToString
+        Dim currUser As String = SystemInformation.UserName
         Dim AddInName As String = ""
 
         'The .addin file name for arutils does NOT include a version number. For Tru add it because
@@ -476,7 +476,6 @@ StartAgain:
         Try
             If File.Exists(logfile) Then File.Delete(logfile)
 
-            Dim FILE_NAME As FileInfo = My.Computer.FileSystem.GetFileInfo(logfile)
             Dim fs As Object
             Dim srw As Object
             fs = CreateObject("Scripting.FileSystemObject")
